@@ -2,7 +2,12 @@
 ' records that the tests run it on.
 Module TestProgram
 
-    Public ReadOnly TodayText As String = DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
+    ' The present moment, some days back, in the records' date layout.
+    Function DaysAgo(days As Integer) As String
+        Return DateTime.Now.AddDays(-days).ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
+    End Function
+
+    Public ReadOnly TodayText As String = DaysAgo(0)
 
     ' Runs "dotnet ValidateTlogsT.dll argument" and returns what it printed.
     Function RunProgram(argument As String) As String

@@ -43,7 +43,7 @@ Public Class ValidateTlogsTTests
 
     <Fact>
     Sub EachBrokenRuleGivesItsReason()
-        Dim old = DateTime.Now.AddDays(-15).ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
+        Dim old = DaysAgo(15)
         Dim header = Function(count As String) Rec("10", "01234", "0", "1", TodayText, "", "", "", "", count)
         Dim detail = Rec("20", "01234", "0", "1", TodayText)
         Dim trailer = Rec("99", "01234", "0", "1", TodayText)
@@ -81,7 +81,7 @@ Public Class ValidateTlogsTTests
 
     <Fact>
     Sub ExceptionStoresSkipAgeStoreMatchAndLongHeader()
-        Dim daysAgo20 = DateTime.Now.AddDays(-20).ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
+        Dim daysAgo20 = DaysAgo(20)
         Dim log = {Rec("10", "09999", "1", "1", daysAgo20, "", "", "", "", "3"),
                    Rec("20", "09999", "1", "1", daysAgo20),
                    Rec("99", "09999", "1", "1", daysAgo20)}
