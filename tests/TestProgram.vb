@@ -46,11 +46,13 @@ Module TestProgram
         Return String.Join(vbTab, fields)
     End Function
 
-    ' A good transaction of today: a register-0 header counting three records, a detail and a trailer.
-    Function GoodLog(store As String) As String()
-        Return {Rec("10", store, "0", "1", TodayText, "", "", "", "", "3"),
-                Rec("20", store, "0", "1", TodayText),
-                Rec("99", store, "0", "1", TodayText)}
+    ' A good transaction, of today unless dated: a header counting three records at field 9, a detail
+    ' and a trailer.
+    Function GoodLog(store As String, Optional register As String = "0", Optional dated As String = Nothing) As String()
+        dated = If(dated, TodayText)
+        Return {Rec("10", store, register, "1", dated, "", "", "", "", "3"),
+                Rec("20", store, register, "1", dated),
+                Rec("99", store, register, "1", dated)}
     End Function
 
 End Module

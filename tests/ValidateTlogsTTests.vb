@@ -81,10 +81,7 @@ Public Class ValidateTlogsTTests
 
     <Fact>
     Sub ExceptionStoresSkipAgeStoreMatchAndLongHeader()
-        Dim daysAgo20 = DaysAgo(20)
-        Dim log = {Rec("10", "09999", "1", "1", daysAgo20, "", "", "", "", "3"),
-                   Rec("20", "09999", "1", "1", daysAgo20),
-                   Rec("99", "09999", "1", "1", daysAgo20)}
+        Dim log = GoodLog("09999", "1", DaysAgo(20))
         Dim root = MakeSetup("; exception stores" & vbLf & "01111" & vbLf, "")
         File.WriteAllLines(root & "tlogs/Tlog01111.001", log)
         File.WriteAllLines(root & "tlogs/Tlog05555.001", log)
