@@ -260,6 +260,15 @@ Module Module1
                                     End If
                                     lngTranRecCount = CLng(strFields(lngTranFieldsD))
                                 Else
+                                    If UBound(strFields) < lngTranRecs Then
+                                        strResults = "Record #" & lngRecNo & " is corrupt."
+                                        Exit Do
+                                    End If
+                                    If Not IsNumeric(strFields(lngTranRecsD)) Then
+                                        strResults = "Invalid record count '" & _
+                                            strFields(lngTranRecsD) & "' at record #" & lngRecNo & "."
+                                        Exit Do
+                                    End If
                                     lngTranRecCount = CLng(strFields(lngTranRecsD))
                                 End If
                             End If
@@ -337,6 +346,10 @@ Module Module1
                     ' otherwise it must parse as a Long.
                     Select Case strRecType
                         Case CStr(30)
+                            If UBound(strFields) < 6 Then
+                                strResults = "Record #" & lngRecNo & " is corrupt."
+                                Exit Do
+                            End If
                             strSku = strFields(6)
                             If Not String.IsNullOrEmpty(strSku) Then
                                 Dim lngSKU As Long = 0
@@ -420,6 +433,7 @@ Module Module1
 
                     Console.WriteLine("ERROR!!!")
                     Console.WriteLine(strTemp)
+                    FileClose(f)
                     Return False
                 End If
                 ' The array stays Nothing when the file has no store lines. CheckExceptions treats
@@ -459,6 +473,7 @@ Module Module1
 
                 Console.WriteLine("ERROR!!!")
                 Console.WriteLine(strTemp)
+                FileClose(f)
                 Return False
             End If
             ' Only the first five characters are the store number. The rest of the line is
@@ -469,6 +484,7 @@ Module Module1
 
                 Console.WriteLine("ERROR!!!")
                 Console.WriteLine(strTemp)
+                FileClose(f)
                 Return False
             End If
             ReDim Preserve arrExcluded(lngReadCycles)
@@ -537,6 +553,7 @@ Module Module1
 
                 Console.WriteLine("ERROR!!!")
                 Console.WriteLine(strTemp)
+                FileClose(f)
                 Return False
             End If
             strEData = Mid(strLine, 1, lngENum - 1)

@@ -65,6 +65,7 @@ Public Class ValidateTlogsTTests
             ({header("3"), Rec("20", "01234", "2", "1", TodayText), trailer}, "Register number 2 at record #2 does not match register number 0 at header record #1."),
             ({Rec(longHeader)}, "Invalid orig_trans_date 'not a date' at record #1."),
             ({header("3"), Rec("30", "01234", "0", "1", TodayText, "", "SKU1"), trailer}, "The SKU value 'SKU1' at record #2 is not numeric."),
+            ({header("3"), Rec("30", "01234", "0", "1", TodayText, ""), trailer}, "Record #2 is corrupt."),
             ({header("3"), detail}, "Expected transaction trailer before end-of-file.")}
         Dim root = MakeSetup("", "")
         For index = 0 To cases.Count - 1
@@ -85,11 +86,15 @@ Public Class ValidateTlogsTTests
         Dim root = MakeSetup("; exception stores" & vbLf & "01111" & vbLf, "")
         File.WriteAllLines(root & "tlogs/Tlog01111.001", log)
         File.WriteAllLines(root & "tlogs/Tlog05555.001", log)
+        File.WriteAllLines(root & "tlogs/Tlog01111.002", {Rec("10", "01111", "1", "1", TodayText, "3")})
+        File.WriteAllLines(root & "tlogs/Tlog01111.003", {Rec("10", "01111", "1", "1", TodayText, "", "", "", "", "x")})
 
         Dim output = RunProgram(root & "ValidateTlogsT.par")
 
         Assert.Contains("*** Good Tlog 'Tlog01111.001' (3)", output)
         Assert.Contains("*** Bad Tlog 'Tlog05555.001'", output)
+        Assert.Contains("*** Bad Tlog 'Tlog01111.002' Record #1 is corrupt.", output)
+        Assert.Contains("*** Bad Tlog 'Tlog01111.003' Invalid record count 'x' at record #1.", output)
     End Sub
 
     <Fact>
