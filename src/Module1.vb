@@ -12,13 +12,12 @@ Module Module1
 
         Dim strResults, strLine As String
         Dim strFields() As String
-        Dim f, lngRecNo, lngTlogFileNo, lngTranRecNo, lngReturnLen As Long
+        Dim f, lngRecNo, lngTlogFileNo, lngTranRecNo As Long
         Dim strRecType, strStore, strReg, strTran, strTranDateH As String
-        Dim strTranDateD, strTranDateT, strSku As String
+        Dim strTranDateT, strSku As String
         Dim lngMinFields, lngTranHeaderRecNo, lngTranRecs, lngTranRecsD, lngTranFields, lngTranFieldsD, lngTranRecCount As Long
-        Dim lngTranStore, lngLocFieldCount As Long
         Dim strTranStore, strTranReg, strTranTranNo, strLocName As String
-        Dim strTlog, strMoveTo, strVoidIDC, strTemp As String
+        Dim strTlog, strMoveTo, strTemp As String
         Dim boolDateError As Boolean
 
         Select Case Command()
@@ -527,7 +526,7 @@ Module Module1
     End Function
     Public Function ImportParam(ByVal strPath As String) As Boolean
         ImportParam = True
-        Dim f, lngReadCycles, lngENum As Long
+        Dim f, lngENum As Long
         Dim strTemp, strLine, strEData As String
         Try
             f = FreeFile()
@@ -541,7 +540,6 @@ Module Module1
             Console.WriteLine(strTemp)
             Return False
         End If
-        lngReadCycles = 0
         Do Until EOF(f)
             ' Each line must read "KEY = value". The first tab after replacing " = " splits key
             ' from value. Unknown keys are ignored, and a key that never appears leaves its
@@ -596,7 +594,7 @@ Module Module1
             Try
                 ' GetAttr throws when the path does not exist, and that exception is what ends the
                 ' search.
-                Dim str As String = GetAttr(strOut & strFile & IIf(lngNameNum = 0, "", "." & AddZeroes(3, lngNameNum)))
+                GetAttr(strOut & strFile & IIf(lngNameNum = 0, "", "." & AddZeroes(3, lngNameNum)))
             Catch ex As Exception
                 boolEndLoop = False
             End Try
@@ -615,7 +613,6 @@ Module Module1
     ''' </summary>
     Function AddZeroes(ByVal intLength As Integer, ByVal strText As String) As String
         Dim lngPlace As Integer
-        strText = strText
         If Len(strText) > intLength Then
             AddZeroes = "FALSE"
         ElseIf Len(strText) = intLength Then
