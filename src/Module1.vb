@@ -182,7 +182,7 @@ Module Module1
                     End If
 
                     Select Case strRecType
-                        Case CStr(10)
+                        Case "10"
                             ' A position above zero means a transaction is still open, so a second
                             ' header before its trailer is rejected.
                             If lngTranRecNo > 0 Then
@@ -273,7 +273,7 @@ Module Module1
                             End If
 
                             lngTranRecNo = 1
-                        Case CStr(99)
+                        Case "99"
                             lngTranRecNo = lngTranRecNo + 1
                             If lngTranRecNo <> lngTranRecCount Then
                                 strResults = "Unexpected transaction trailer at record #" & _
@@ -304,7 +304,7 @@ Module Module1
                     ' register and transaction number as exact text. "01" and "1" count as
                     ' different.
                     Select Case strRecType
-                        Case CStr(10)
+                        Case "10"
                         Case Else
                             strStore = strFields(1)
                             If strStore <> strTranStore Then
@@ -344,7 +344,7 @@ Module Module1
                     ' Only type-30 records carry a SKU in field 6. An empty SKU is allowed;
                     ' otherwise it must parse as a Long.
                     Select Case strRecType
-                        Case CStr(30)
+                        Case "30"
                             If UBound(strFields) < 6 Then
                                 strResults = "Record #" & lngRecNo & " is corrupt."
                                 Exit Do
