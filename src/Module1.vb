@@ -13,8 +13,8 @@ Module Module1
         Dim strResults, strLine As String
         Dim strFields() As String
         Dim f, lngRecNo, lngTlogFileNo, lngTranRecNo As Long
-        Dim strRecType, strStore, strReg, strTran, strTranDateH As String
-        Dim strTranDateT, strSku As String
+        Dim strRecType, strStore, strReg, strTran, strDate As String
+        Dim strTranDate, strSku As String
         Dim lngMinFields, lngTranHeaderRecNo, lngTranRecs, lngTranRecsD, lngTranFields, lngTranFieldsD, lngTranRecCount As Long
         Dim strTranStore, strTranReg, strTranTranNo, strLocName As String
         Dim strTlog, strMoveTo, strTemp As String
@@ -145,27 +145,27 @@ Module Module1
                     End If
 
                     boolDateError = False
-                    strTranDateH = strFields(4)
-                    If Not IsDate(strTranDateH) Then
+                    strDate = strFields(4)
+                    If Not IsDate(strDate) Then
                         boolDateError = True
                     Else
                         ' The date must be exactly 19 characters with separators at positions 5,
                         ' 8, 11, 14 and 17, matching the layout yyyy-MM-dd HH:mm:ss.
-                        If Len(strTranDateH) <> 19 Then
+                        If Len(strDate) <> 19 Then
                             boolDateError = True
                         Else
-                            If Mid(strTranDateH, 5, 1) <> "-" Or _
-                            Mid(strTranDateH, 8, 1) <> "-" Or _
-                            Mid(strTranDateH, 11, 1) <> " " Or _
-                            Mid(strTranDateH, 14, 1) <> ":" Or _
-                            Mid(strTranDateH, 17, 1) <> ":" Then
+                            If Mid(strDate, 5, 1) <> "-" Or _
+                            Mid(strDate, 8, 1) <> "-" Or _
+                            Mid(strDate, 11, 1) <> " " Or _
+                            Mid(strDate, 14, 1) <> ":" Or _
+                            Mid(strDate, 17, 1) <> ":" Then
                                 boolDateError = True
                             End If
                         End If
                     End If
                     If boolDateError Then
                         strResults = "Invalid transaction date '" & _
-                            strTranDateH & "' at record #" & lngRecNo & "."
+                            strDate & "' at record #" & lngRecNo & "."
                         Exit Do
                     End If
 
@@ -174,9 +174,9 @@ Module Module1
                     If Not CheckExceptions(lngTlogFileNo) Then
                         ' The limit is midnight 14 days before today, so the time of day in the
                         ' record is never what tips it over.
-                        If CDate(strTranDateH) < Now.Date.AddDays(-14) Then
+                        If CDate(strDate) < Now.Date.AddDays(-14) Then
                             strResults = "Transaction date '" & _
-                                strTranDateH & "' is too old at record #" & lngRecNo & "."
+                                strDate & "' is too old at record #" & lngRecNo & "."
                             Exit Do
                         End If
                     End If
@@ -208,7 +208,7 @@ Module Module1
                             strTranStore = strStore
                             strTranReg = strFields(2)
                             strTranTranNo = strFields(3)
-                            strTranDateT = strFields(4)
+                            strTranDate = strFields(4)
                             If CDbl(strTranReg) = 0 Then
                                 If UBound(strFields) < lngTranRecs Then
                                     strResults = "Record #" & lngRecNo & " is corrupt."
@@ -330,12 +330,11 @@ Module Module1
                                     " at header record #" & lngTranHeaderRecNo & "."
                                 Exit Do
                             End If
-                            ' strTranDateH holds this record's date and strTranDateT the header's
-                            ' date. Both are compared as text.
-                            If strTranDateH <> strTranDateT Then
-                                strResults = "Transaction date " & strTranDateH & _
+                            ' The record's date and the header's date are compared as text.
+                            If strDate <> strTranDate Then
+                                strResults = "Transaction date " & strDate & _
                                     " at record #" & lngRecNo & _
-                                    " does not match transaction date " & strTranDateT & _
+                                    " does not match transaction date " & strTranDate & _
                                     " at header record #" & lngTranHeaderRecNo & "."
                                 Exit Do
                             End If
