@@ -16,7 +16,7 @@ Module Module1
         Dim strRecType, strStore, strReg, strTran, strDate As String
         Dim strTranDate, strSku As String
         Dim lngMinFields, lngTranHeaderRecNo, lngTranRecs, lngTranRecsD, lngTranFields, lngTranFieldsD, lngTranRecCount As Long
-        Dim strTranStore, strTranReg, strTranTranNo, strLocName As String
+        Dim strTranStore, strTranReg, strTranTranNo, strMessage As String
         Dim strTlog, strMoveTo, strTemp As String
         Dim boolDateError As Boolean
 
@@ -368,16 +368,16 @@ Module Module1
                 FileClose(f)
             End If
             If strResults <> "" Then
-                strLocName = "*** Bad Tlog '" & strTlog & "' " & strResults
+                strMessage = "*** Bad Tlog '" & strTlog & "' " & strResults
                 ' strResults is cleared before the next file so that one bad file does not mark
                 ' the following files bad.
                 strResults = ""
                 If Not MoveFile(parTlogs, parMoveBad, strTlog) Then
                     Exit Sub
                 End If
-                strLocName = strLocName & vbCrLf & "Moved to " & parMoveBad
+                strMessage = strMessage & vbCrLf & "Moved to " & parMoveBad
             Else
-                strLocName = "*** Good Tlog '" & _
+                strMessage = "*** Good Tlog '" & _
                     strTlog & "' (" & lngRecNo & ")"
                 ' Only good logs are split by the exclude list. Bad logs always go to the bad
                 ' folder.
@@ -391,12 +391,12 @@ Module Module1
                 End If
                 ' A destination of "NULL" leaves the log where it is. MoveFile returns without
                 ' renaming.
-                strLocName = strLocName & vbCrLf & _
+                strMessage = strMessage & vbCrLf & _
                     IIf(strMoveTo = "NULL", "Tlog Not Moved", "Moved to " & strMoveTo)
 
             End If
 
-            Console.WriteLine(strLocName)
+            Console.WriteLine(strMessage)
 
             ' Dir with no argument continues the "Tlog*.*" search started above.
             strTlog = Dir()
