@@ -525,8 +525,8 @@ Module Module1
     End Function
     Public Function ImportParam(ByVal strPath As String) As Boolean
         ImportParam = True
-        Dim f, lngENum As Long
-        Dim strTemp, strLine, strEData As String
+        Dim f, lngTabPos As Long
+        Dim strTemp, strLine, strKey As String
         Try
             f = FreeFile()
             ' Open parameter file for reading.
@@ -544,8 +544,8 @@ Module Module1
             ' from value. Unknown keys are ignored, and a key that never appears leaves its
             ' setting unset.
             strLine = Replace(LineInput(f), " = ", vbTab)
-            lngENum = InStr(strLine, vbTab)
-            If lngENum = 0 Then
+            lngTabPos = InStr(strLine, vbTab)
+            If lngTabPos = 0 Then
                 strTemp = "Corrupt Parameter File."
 
                 Console.WriteLine("ERROR!!!")
@@ -553,20 +553,20 @@ Module Module1
                 FileClose(f)
                 Return False
             End If
-            strEData = Mid(strLine, 1, lngENum - 1)
-            Select Case strEData
+            strKey = Mid(strLine, 1, lngTabPos - 1)
+            Select Case strKey
                 Case "TLOGS"
-                    parTlogs = Mid(strLine, lngENum + 1)
+                    parTlogs = Mid(strLine, lngTabPos + 1)
                 Case "MOVEGOOD"
-                    parMoveGood = Mid(strLine, lngENum + 1)
+                    parMoveGood = Mid(strLine, lngTabPos + 1)
                 Case "MOVEBAD"
-                    parMoveBad = Mid(strLine, lngENum + 1)
+                    parMoveBad = Mid(strLine, lngTabPos + 1)
                 Case "EXCEPTIONS"
-                    parExceptions = Mid(strLine, lngENum + 1)
+                    parExceptions = Mid(strLine, lngTabPos + 1)
                 Case "EXCLUDEFILE"
-                    parExcludeFile = Mid(strLine, lngENum + 1)
+                    parExcludeFile = Mid(strLine, lngTabPos + 1)
                 Case "MOVEGOODEXCLUDE"
-                    parMoveGoodExclude = Mid(strLine, lngENum + 1)
+                    parMoveGoodExclude = Mid(strLine, lngTabPos + 1)
             End Select
         Loop
         FileClose(f)
