@@ -405,7 +405,7 @@ Module Module1
 
     Public Function ImportExceptions() As Boolean
         ImportExceptions = True
-        Dim f, lngReadCycles As Long
+        Dim f, lngStoreCount As Long
         Dim strTemp, strLine As String
 
         Try
@@ -420,7 +420,7 @@ Module Module1
             Console.WriteLine(strTemp)
             Return False
         End If
-        lngReadCycles = 0
+        lngStoreCount = 0
         Do Until EOF(f)
             strLine = LineInput(f)
             ' Lines starting with ";" are comments. Every other line, blank lines included, must
@@ -436,9 +436,9 @@ Module Module1
                 End If
                 ' The array stays Nothing when the file has no store lines. CheckExceptions treats
                 ' that as an empty list.
-                ReDim Preserve arrExceptions(lngReadCycles)
-                arrExceptions(lngReadCycles) = CLng(strLine)
-                lngReadCycles = lngReadCycles + 1
+                ReDim Preserve arrExceptions(lngStoreCount)
+                arrExceptions(lngStoreCount) = CLng(strLine)
+                lngStoreCount = lngStoreCount + 1
             End If
         Loop
         FileClose(f)
@@ -446,7 +446,7 @@ Module Module1
     End Function
     Public Function ImportExcludeFile() As Boolean
         ImportExcludeFile = True
-        Dim f, lngReadCycles As Long
+        Dim f, lngStoreCount As Long
         Dim strTemp, strLine As String
 
         Try
@@ -463,7 +463,7 @@ Module Module1
             Return False
         End If
 
-        lngReadCycles = 0
+        lngStoreCount = 0
         Do Until EOF(f)
             strLine = LineInput(f)
             If Len(strLine) < 5 Then
@@ -485,9 +485,9 @@ Module Module1
                 FileClose(f)
                 Return False
             End If
-            ReDim Preserve arrExcluded(lngReadCycles)
-            arrExcluded(lngReadCycles) = CLng(strLine)
-            lngReadCycles = lngReadCycles + 1
+            ReDim Preserve arrExcluded(lngStoreCount)
+            arrExcluded(lngStoreCount) = CLng(strLine)
+            lngStoreCount = lngStoreCount + 1
         Loop
         FileClose(f)
         Return True
@@ -496,27 +496,27 @@ Module Module1
     ''' <summary>
     ''' The match is numeric, so "01234" in the list matches store 1234 taken from the file name.
     ''' </summary>
-    Public Function CheckExceptions(ByVal strStore As Long) As Boolean
+    Public Function CheckExceptions(ByVal lngStore As Long) As Boolean
         CheckExceptions = False
         If arrExceptions Is Nothing Then
             Exit Function
         End If
-        Dim lngRecNo As Integer
-        For lngRecNo = 0 To UBound(arrExceptions)
-            If arrExceptions(lngRecNo) = strStore Then
+        Dim lngIndex As Integer
+        For lngIndex = 0 To UBound(arrExceptions)
+            If arrExceptions(lngIndex) = lngStore Then
                 CheckExceptions = True
                 Exit For
             End If
         Next
     End Function
-    Public Function CheckExcluded(ByVal strStore As Long) As Boolean
+    Public Function CheckExcluded(ByVal lngStore As Long) As Boolean
         CheckExcluded = False
         If arrExcluded Is Nothing Then
             Exit Function
         End If
-        Dim lngRecNo As Integer
-        For lngRecNo = 0 To UBound(arrExcluded)
-            If arrExcluded(lngRecNo) = strStore Then
+        Dim lngIndex As Integer
+        For lngIndex = 0 To UBound(arrExcluded)
+            If arrExcluded(lngIndex) = lngStore Then
                 CheckExcluded = True
                 Exit For
             End If
